@@ -129,7 +129,6 @@ Partial Class Reports_report_OCEnt_rensavio
         Dim strPath As String = Request.PhysicalApplicationPath
         Dim strFileName As String = "Language01.xml"
         Dim intPage As Integer = 205
-        Dim strLangColumnName As String
 
         If Session("LangID") Is Nothing Then
             Session("LangID") = 1
