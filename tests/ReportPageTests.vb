@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Text.RegularExpressions
 Imports Xunit
 
 ' Each job of the page through the started site, on db/sample-data.sql.
