@@ -48,6 +48,7 @@ Namespace POSBackOfficeReport
 
             Dim strTimeFormat As String = IIf(isDaily, "HH:mm", "dd/MM/yyyy HH:mm")
             Dim decTotal(2) As Decimal ' 1 = OC., 2 = Ent.
+            Dim FormatAmount = Function(decAmount As Decimal) decAmount.ToString("#,##0.00", CultureInfo.InvariantCulture)
             Dim objHtml As New StringBuilder("<table class=""report"" width=""100%"" cellpadding=""3"" cellspacing=""1""><tr bgcolor=""" & strAdminBGColor & """>")
             Dim i As Integer
             For i = 0 To 5
@@ -57,7 +58,7 @@ Namespace POSBackOfficeReport
             For i = 0 To dtData.Rows.Count - 1
                 Dim objRow As DataRow = dtData.Rows(i)
                 Dim intColumn As Integer = arrOCEntGroupColumn(Array.IndexOf(arrOCEntGroupID, CInt(objRow("GroupID"))))
-                Dim strAmount As String = CDec(objRow("Amount")).ToString("#,##0.00", CultureInfo.InvariantCulture)
+                Dim strAmount As String = FormatAmount(objRow("Amount"))
                 decTotal(intColumn) += CDec(objRow("Amount"))
                 objHtml.Append("<tr" & IIf(i Mod 2 = 1, " bgcolor=""" & strGrayBGColor & """", "") & "><td>" & _
                     CDate(objRow("SaleDateTime")).ToString(strTimeFormat, CultureInfo.InvariantCulture) & "</td><td>" & _
@@ -66,8 +67,8 @@ Namespace POSBackOfficeReport
                     "</td><td align=""right"">" & IIf(intColumn = 2, strAmount, "") & "</td></tr>")
             Next
             objHtml.Append("<tr bgcolor=""" & strAdminBGColor & """><td colspan=""4"">" & GetLanguageText(dtLang, 14, strLangColumnName, arrCaption(6)) & _
-                "</td><td align=""right"">" & decTotal(1).ToString("#,##0.00", CultureInfo.InvariantCulture) & _
-                "</td><td align=""right"">" & decTotal(2).ToString("#,##0.00", CultureInfo.InvariantCulture) & "</td></tr></table>")
+                "</td><td align=""right"">" & FormatAmount(decTotal(1)) & _
+                "</td><td align=""right"">" & FormatAmount(decTotal(2)) & "</td></tr></table>")
             Return objHtml.ToString()
         End Function
 
