@@ -255,8 +255,13 @@ Partial Class Reports_report_OCEnt_rensavio
         ' case-insensitive. Here the end date is used as given and is not moved a day forward.
         If Not Request.QueryString("fromDate") Is Nothing And Not Request.QueryString("todate") Is Nothing Then
 
-            dtDateBegin = Request.QueryString("fromdate")
-            dtDateEnd = Request.QueryString("toDate")
+            Try
+                dtDateBegin = Request.QueryString("fromdate")
+                dtDateEnd = Request.QueryString("toDate")
+            Catch ex As Exception
+                Me.errorMsg.InnerHtml = "Invalid Select Date"
+                Exit Sub
+            End Try
 
             strHeader &= "(" & dtDateBegin.ToString("dd MMMM yyyy", displayInvc) & "-" & dtDateEnd.ToString("dd MMMM yyyy", displayInvc) & ")"
 
