@@ -69,10 +69,10 @@ Partial Class Reports_report_OCEnt_rensavio
                 ' To display date correctly by Language
                 strCultureString = POSUtilSQL.GetCultureStringFromLanguage(objDB, objCnn, langID)
 
-                displayInvc = New System.Globalization.CultureInfo(strCultureString)
+                displayInvc = New CultureInfo(strCultureString)
                 ' The invariant culture is used for machine-facing text such as the export file
                 ' name. displayInvc is used for the dates people read.
-                invc = System.Globalization.CultureInfo.InvariantCulture
+                invc = CultureInfo.InvariantCulture
 
                 dtLangDefault = getProp.GetLangData(999, 2, -1, Request)
                 SetLangaugeDataTable()
@@ -173,8 +173,8 @@ Partial Class Reports_report_OCEnt_rensavio
             For i = 0 To dtData.Rows.Count - 1
 
                 li = New ListItem
-                li.Text = (dtData.Rows(i).Item("ProductLevelName"))
-                li.Value = (dtData.Rows(i).Item("ProductLevelID"))
+                li.Text = dtData.Rows(i).Item("ProductLevelName")
+                li.Value = dtData.Rows(i).Item("ProductLevelID")
                 cboShop.Items.Add(li)
 
             Next
@@ -201,7 +201,7 @@ Partial Class Reports_report_OCEnt_rensavio
         For i = 0 To dtData.Rows.Count - 1
 
             li = New ListItem
-            li.Text = (dtData.Rows(i).Item("GroupName"))
+            li.Text = dtData.Rows(i).Item("GroupName")
             ' The value is "GroupID|ColumnType". Both parts must be whole numbers without "|",
             ' because they are split and stored in Integer arrays.
             li.Value = dtData.Rows(i).Item("GroupID") & "|" & dtData.Rows(i).Item("ColumnType")
