@@ -389,11 +389,10 @@ Partial Class Reports_report_OCEnt_rensavio
                                                       optMonthly.Checked, optDateRange.Checked, arrOCEntGroupID, arrOCEntGroupColumn, strTempPath, Session("StaffRole"))
 
 
-        Dim strCurLangColumnName As String = "lang" & Session("LangID").ToString
         Dim dtServerCurDateTime As Date = POSUtilSQL.GetServerCurrentDateTime(objDB, objCnn)
 
         ' This needs at least three rows in dtLangDefault and a column "lang" plus LangID.
-        Me.CreateReportDate.InnerHtml = dtLangDefault.Rows(2).Item(strCurLangColumnName) & " " & dtServerCurDateTime.ToString(FormatObject.FullDateTimeFormat, displayInvc)
+        Me.CreateReportDate.InnerHtml = dtLangDefault.Rows(2).Item(strLangColumnName) & " " & dtServerCurDateTime.ToString(FormatObject.FullDateTimeFormat, displayInvc)
 
         ' Export sends this combined HTML, not the controls, so it must be built after the header,
         ' the timestamp and the body are set.
