@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-' Each job of the page through the started site, on db/sample-data.sql.
+' The page's uses through the started site, on db/sample-data.sql.
 Public Class ReportPageTests
 
     Private Const strOneDay As String = "ReportType=optDaily;cboDailDay=5;cboDailyMonth=3;cboDailyYear=2026"
